@@ -1,0 +1,78 @@
+Imports System.Net
+Imports System.IO.Compression
+
+Public Class ServerSettings
+    Dim draggable As Boolean
+    Dim mouseX As Integer
+    Dim mouseY As Integer
+    ''' <summary>
+    ''' Both downloads share this client, and WebClient allows one operation at a time, so the first
+    ''' must finish before Timer3 starts the second.
+    ''' </summary>
+    Dim wClient As New System.Net.WebClient
+    Dim serverpath As String = "C:\FiveMServerCreator\"
+    Dim resourcesfolder As String = serverpath + "\resources.zip"
+
+    Private Sub ServerSettings_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        Timer1.Start()
+    End Sub
+
+    Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
+        Me.wClient.DownloadFileAsync(New System.Uri("https://drive.google.com/uc?authuser=0&id=YOUR_FILE_ID&export=download"), serverpath + "\resources.zip")
+        Timer1.Stop()
+        Timer2.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Runs 15 seconds after the download starts, not when it completes, so resources.zip must be
+    ''' fully written by then.
+    ''' </summary>
+    Private Sub Timer2_Tick(sender As Object, e As EventArgs) Handles Timer2.Tick
+        Dim shell As New Shell32.Shell
+        Dim des As Shell32.Folder = shell.NameSpace("C:\FiveMServerCreator\")
+        Dim src As Shell32.Folder = shell.NameSpace("C:\FiveMServerCreator\resources.zip")
+        ' Option 4 hides the shell's progress dialog.
+        des.CopyHere(src.Items, 4)
+        Timer2.Stop()
+        Timer3.Start()
+    End Sub
+
+    Private Sub Timer3_Tick(sender As Object, e As EventArgs) Handles Timer3.Tick
+        My.Computer.FileSystem.DeleteFile("C:\FiveMServerCreator\resources.zip")
+        Me.wClient.DownloadFileAsync(New System.Uri("https://runtime.fivem.net/artifacts/fivem/build_server_windows/master/858-5a372a73ecf3318576f4196825d18e184227dd55/server.zip"), serverpath + "\server.zip")
+        Timer4.Start()
+        Timer3.Stop()
+    End Sub
+
+    Private Sub Timer4_Tick(sender As Object, e As EventArgs) Handles Timer4.Tick
+        Dim shell As New Shell32.Shell
+        Dim src As String = "C:\FiveMServerCreator\"
+        Dim des As String = "C:\FiveMServerCreator\server.zip"
+        ' Throws if any extracted file already exists, so a repeat run needs the old files gone
+        ' first.
+        ZipFile.ExtractToDirectory(des, src)
+        My.Application.DoEvents()
+        My.Computer.FileSystem.DeleteFile("C:\FiveMServerCreator\server.zip")
+        Me.Close()
+        Form1.Show()
+    End Sub
+
+    Private Sub ServerSettings_MouseDown(sender As Object, e As MouseEventArgs) Handles MyBase.MouseDown
+        draggable = True
+        ' Grab offset: a cursor at (500, 300) on a window at (400, 250) gives (100, 50), which
+        ' stays fixed while dragging.
+        mouseX = Windows.Forms.Cursor.Position.X - Me.Left
+        mouseY = Windows.Forms.Cursor.Position.Y - Me.Top
+    End Sub
+
+    Private Sub ServerSettings_MouseMove(sender As Object, e As MouseEventArgs) Handles MyBase.MouseMove
+        If draggable Then
+            Me.Top = Windows.Forms.Cursor.Position.Y - mouseY
+            Me.Left = Windows.Forms.Cursor.Position.X - mouseX
+        End If
+    End Sub
+
+    Private Sub ServerSettings_MouseUp(sender As Object, e As MouseEventArgs) Handles MyBase.MouseUp
+        draggable = False
+    End Sub
+End Class
