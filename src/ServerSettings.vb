@@ -10,15 +10,16 @@ Public Class ServerSettings
     ''' must finish before Timer3 starts the second.
     ''' </summary>
     Dim wClient As New System.Net.WebClient
-    Dim serverpath As String = "C:\FiveMServerCreator\"
-    Dim resourcesfolder As String = serverpath + "\resources.zip"
+    Dim serverpath As String = My.Settings.ServerPath
+    Dim resourcesfolder As String = IO.Path.Combine(serverpath, "resources.zip")
 
     Private Sub ServerSettings_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        My.Computer.FileSystem.CreateDirectory(serverpath)
         Timer1.Start()
     End Sub
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
-        Me.wClient.DownloadFileAsync(New System.Uri("https://drive.google.com/uc?authuser=0&id=YOUR_FILE_ID&export=download"), serverpath + "\resources.zip")
+        Me.wClient.DownloadFileAsync(New System.Uri(My.Settings.ResourcesUrl), resourcesfolder)
         Timer1.Stop()
         Timer2.Start()
     End Sub
@@ -29,8 +30,8 @@ Public Class ServerSettings
     ''' </summary>
     Private Sub Timer2_Tick(sender As Object, e As EventArgs) Handles Timer2.Tick
         Dim shell As New Shell32.Shell
-        Dim des As Shell32.Folder = shell.NameSpace("C:\FiveMServerCreator\")
-        Dim src As Shell32.Folder = shell.NameSpace("C:\FiveMServerCreator\resources.zip")
+        Dim des As Shell32.Folder = shell.NameSpace(serverpath)
+        Dim src As Shell32.Folder = shell.NameSpace(resourcesfolder)
         ' Option 4 hides the shell's progress dialog.
         des.CopyHere(src.Items, 4)
         Timer2.Stop()
@@ -38,23 +39,23 @@ Public Class ServerSettings
     End Sub
 
     Private Sub Timer3_Tick(sender As Object, e As EventArgs) Handles Timer3.Tick
-        My.Computer.FileSystem.DeleteFile("C:\FiveMServerCreator\resources.zip")
-        Me.wClient.DownloadFileAsync(New System.Uri("https://runtime.fivem.net/artifacts/fivem/build_server_windows/master/858-5a372a73ecf3318576f4196825d18e184227dd55/server.zip"), serverpath + "\server.zip")
+        My.Computer.FileSystem.DeleteFile(resourcesfolder)
+        Me.wClient.DownloadFileAsync(New System.Uri(My.Settings.ServerUrl), IO.Path.Combine(serverpath, "server.zip"))
         Timer4.Start()
         Timer3.Stop()
     End Sub
 
     Private Sub Timer4_Tick(sender As Object, e As EventArgs) Handles Timer4.Tick
         Dim shell As New Shell32.Shell
-        Dim src As String = "C:\FiveMServerCreator\"
-        Dim des As String = "C:\FiveMServerCreator\server.zip"
+        Dim src As String = serverpath
+        Dim des As String = IO.Path.Combine(serverpath, "server.zip")
         ' Throws if any extracted file already exists, so a repeat run needs the old files gone
         ' first.
         ZipFile.ExtractToDirectory(des, src)
         My.Application.DoEvents()
-        My.Computer.FileSystem.DeleteFile("C:\FiveMServerCreator\server.zip")
-        Me.Close()
+        My.Computer.FileSystem.DeleteFile(des)
         Form1.Show()
+        Me.Close()
     End Sub
 
     Private Sub ServerSettings_MouseDown(sender As Object, e As MouseEventArgs) Handles MyBase.MouseDown
