@@ -25,16 +25,17 @@ Public Class ServerSettings
     End Sub
 
     ''' <summary>
-    ''' Runs 15 seconds after the download starts, not when it completes, so resources.zip must be
-    ''' fully written by then.
+    ''' Runs every 15 seconds after the download starts, and unpacks resources.zip at the first tick
+    ''' that finds the download finished.
     ''' </summary>
     Private Sub Timer2_Tick(sender As Object, e As EventArgs) Handles Timer2.Tick
+        If Me.wClient.IsBusy Then Exit Sub
+        Timer2.Stop()
         Dim shell As New Shell32.Shell
         Dim des As Shell32.Folder = shell.NameSpace(serverpath)
         Dim src As Shell32.Folder = shell.NameSpace(resourcesfolder)
         ' Option 4 hides the shell's progress dialog.
         des.CopyHere(src.Items, 4)
-        Timer2.Stop()
         Timer3.Start()
     End Sub
 
@@ -46,6 +47,8 @@ Public Class ServerSettings
     End Sub
 
     Private Sub Timer4_Tick(sender As Object, e As EventArgs) Handles Timer4.Tick
+        If Me.wClient.IsBusy Then Exit Sub
+        Timer4.Stop()
         Dim shell As New Shell32.Shell
         Dim src As String = serverpath
         Dim des As String = IO.Path.Combine(serverpath, "server.zip")
