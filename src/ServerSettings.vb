@@ -11,7 +11,7 @@ Public Class ServerSettings
     ''' </summary>
     Dim wClient As New System.Net.WebClient
     Dim serverpath As String = My.Settings.ServerPath
-    Dim resourcesfolder As String = IO.Path.Combine(serverpath, "resources.zip")
+    Dim resourcesZip As String = IO.Path.Combine(serverpath, "resources.zip")
 
     Private Sub ServerSettings_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         My.Computer.FileSystem.CreateDirectory(serverpath)
@@ -19,7 +19,7 @@ Public Class ServerSettings
     End Sub
 
     Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
-        Me.wClient.DownloadFileAsync(New System.Uri(My.Settings.ResourcesUrl), resourcesfolder)
+        Me.wClient.DownloadFileAsync(New System.Uri(My.Settings.ResourcesUrl), resourcesZip)
         Timer1.Stop()
         Timer2.Start()
     End Sub
@@ -33,14 +33,14 @@ Public Class ServerSettings
         Timer2.Stop()
         Dim shell As New Shell32.Shell
         Dim des As Shell32.Folder = shell.NameSpace(serverpath)
-        Dim src As Shell32.Folder = shell.NameSpace(resourcesfolder)
+        Dim src As Shell32.Folder = shell.NameSpace(resourcesZip)
         ' Option 4 hides the shell's progress dialog.
         des.CopyHere(src.Items, 4)
         Timer3.Start()
     End Sub
 
     Private Sub Timer3_Tick(sender As Object, e As EventArgs) Handles Timer3.Tick
-        My.Computer.FileSystem.DeleteFile(resourcesfolder)
+        My.Computer.FileSystem.DeleteFile(resourcesZip)
         Me.wClient.DownloadFileAsync(New System.Uri(My.Settings.ServerUrl), IO.Path.Combine(serverpath, "server.zip"))
         Timer4.Start()
         Timer3.Stop()
