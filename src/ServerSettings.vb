@@ -49,14 +49,12 @@ Public Class ServerSettings
     Private Sub Timer4_Tick(sender As Object, e As EventArgs) Handles Timer4.Tick
         If Me.wClient.IsBusy Then Exit Sub
         Timer4.Stop()
-        Dim shell As New Shell32.Shell
-        Dim src As String = serverpath
-        Dim des As String = IO.Path.Combine(serverpath, "server.zip")
+        Dim serverZip As String = IO.Path.Combine(serverpath, "server.zip")
         ' Throws if any extracted file already exists, so a repeat run needs the old files gone
         ' first.
-        ZipFile.ExtractToDirectory(des, src)
+        ZipFile.ExtractToDirectory(serverZip, serverpath)
         My.Application.DoEvents()
-        My.Computer.FileSystem.DeleteFile(des)
+        My.Computer.FileSystem.DeleteFile(serverZip)
         Form1.Show()
         Me.Close()
     End Sub
